@@ -362,7 +362,7 @@ Module ColorConversions
                     End If
                 End If
                 dh = 2 * Math.Sqrt(c1c * c2c) * Math.Sin(DegreesToRadians(dh / 2))
-                Dim alp As Double = (l1 - l2) / 2
+                Dim alp As Double = (l1 + l2) / 2
                 Dim ac1c2c As Double = (c1c + c2c) / 2
                 Dim mh As Double = h1 + h2
                 Dim ahp As Double
@@ -651,7 +651,7 @@ Module ColorConversions
                     End If
                 End If
                 dh = 2 * Math.Sqrt(c1c * c2c) * Math.Sin(DegreesToRadians(dh / 2))
-                Dim alp As Double = (l1 - l2) / 2
+                Dim alp As Double = (l1 + l2) / 2
                 Dim ac1c2c As Double = (c1c + c2c) / 2
                 Dim mh As Double = h1 + h2
                 Dim ahp As Double
