@@ -117,7 +117,7 @@ Module ColorConversions
     Public Function RgbToYiq(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As ColorValues
         ' Inputs stay on the 0..255 scale; each chroma row sums to zero, so any grey gives I = Q =
         ' 0.
-        Return New ColorValues With {.FirstValue = 0.299 * red + 0.587 * green + 0.114 * blue, .SecondValue = -0.14713769751693 * red - 0.28886230248307 * green + 0.436 * blue, .ThirdValue = 0.615 * red - 0.5149857346647646 * green - 0.10001426533523537 * blue}
+        Return New ColorValues With {.FirstValue = 0.299 * red + 0.587 * green + 0.114 * blue, .SecondValue = 0.596 * red - 0.274 * green - 0.322 * blue, .ThirdValue = 0.211 * red - 0.523 * green + 0.312 * blue}
     End Function
     Public Function RgbToCmyk(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As ColorValues
 
@@ -296,8 +296,8 @@ Module ColorConversions
         Return New ColorValues With {.FirstValue = 0.299 * red + 0.587 * green + 0.114 * blue, .SecondValue = -0.169 * red - 0.331 * green + 0.5 * blue + CDbl(128), .ThirdValue = 0.5 * red - 0.419 * green - 0.081 * blue + CDbl(128)}
     End Function
     Public Function RgbToYuv(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As ColorValues
-        ' Same Y and U rows as RgbToYcbcr but without the 128 offset.
-        Return New ColorValues With {.FirstValue = 0.299 * red + 0.587 * green + 0.114 * blue, .SecondValue = -0.169 * red - 0.331 * green + 0.5 * blue, .ThirdValue = 0.615 * red - 0.419 * green - 0.081 * blue}
+        ' Same rows as RgbToYcbcr but without the 128 offset.
+        Return New ColorValues With {.FirstValue = 0.299 * red + 0.587 * green + 0.114 * blue, .SecondValue = -0.169 * red - 0.331 * green + 0.5 * blue, .ThirdValue = 0.5 * red - 0.419 * green - 0.081 * blue}
     End Function
 
     ''' <summary>
@@ -521,7 +521,7 @@ Module ColorConversions
                 Dim sh As Double = sc * (f * t + 1 - f)
 
                 ' Weights come from the first colour, so the result depends on argument order.
-                Return Math.Sqrt(dlp / 2 * sl * (dlp / 2 * sl) + dc / sc * (dc / sc) +
+                Return Math.Sqrt(dlp / (2 * sl) * (dlp / (2 * sl)) + dc / sc * (dc / sc) +
                                  dhp / sh * (dhp / sh))
             Case 4
                 ' Only chroma magnitude is compared; hue and lightness are ignored.
@@ -749,12 +749,12 @@ Module ColorConversions
                 End If
                 Dim v6 As Double = 0.0638 * v1 / (1 + 0.0131 * v1) + 0.638
                 Dim v7 As Double = (v5 * v4 + 1.0 - v5) * v6
-                Dim v8 As Double = Math.Sqrt(((a2 - a1) ^ 2) +
+                Dim v8 As Double = Math.Sqrt(Math.Max(0, ((a2 - a1) ^ 2) +
                                              ((b2 - b1) ^
                                               2) - (v2 -
-                                                    v1) ^ 2)
-                v3 *= (l2 - l1)
-                v6 *= (v2 - v1)
+                                                    v1) ^ 2))
+                v3 = (l2 - l1) / v3
+                v6 = (v2 - v1) / v6
                 v7 = v8 / v7
                 Return Math.Sqrt(v3 ^ 2 + v6 ^ 2 + v7 ^ 2)
 

@@ -12,7 +12,7 @@ Public Class ColorConversionsTests
         AssertValues(0, 1, 0.5, RgbToHsb(255, 0, 0))
         AssertValues(0, 1, 0.5, RgbToHsl(255, 0, 0))
         AssertValues(0, 1, 1, RgbToHsv(255, 0, 0))
-        AssertValues(76.245, -37.52011, 156.825, RgbToYiq(255, 0, 0))
+        AssertValues(76.245, 151.98, 53.805, RgbToYiq(255, 0, 0))
         AssertValues(0, 255, 255, RgbToCmyk(255, 0, 0))
         AssertValues(41.24, 21.26, 1.93, RgbToXyz(255, 0, 0))
         AssertValues(53.2329, 80.1093, 67.2201, RgbToLab(255, 0, 0))
@@ -21,7 +21,7 @@ Public Class ColorConversionsTests
         AssertValues(53.2329, 175.053, 37.7505, RgbToLuv(255, 0, 0))
         AssertValues(21.26, 0.64006, 0.32997, RgbToXyy(255, 0, 0))
         AssertValues(76.245, 84.905, 255.5, RgbToYcbcr(255, 0, 0))
-        AssertValues(76.245, -43.095, 156.825, RgbToYuv(255, 0, 0))
+        AssertValues(76.245, -43.095, 127.5, RgbToYuv(255, 0, 0))
     End Sub
 
     <Fact>
@@ -82,13 +82,13 @@ Public Class ColorConversionsTests
     <InlineData(0, 27.14923)>
     <InlineData(1, 34.68916)>
     <InlineData(2, 36.86801)>
-    <InlineData(3, 38.51179)>
+    <InlineData(3, 37.92328)>
     <InlineData(4, 28.30584)>
     <InlineData(5, 5.38788)>
     <InlineData(6, 26.13975)>
     <InlineData(7, 27.14923)>
     <InlineData(15, 34.68916)>
-    <InlineData(46, 34.35572)>
+    <InlineData(46, 42.10875)>
     <InlineData(99, 0)>
     Public Sub DifferenceOfTwoLabColoursByMethod(ByVal method As Integer, ByVal expected As Double)
         Assert.Equal(expected, ComputeColorDifference(method, 50, 2.5, 0, 73, 25, -18), 0.0001)
@@ -109,12 +109,13 @@ Public Class ColorConversionsTests
     End Sub
 
     ' The weights of methods 3 and 46 come from the first colour: its hue (164..345 or not) and
-    ' a lightness below 16.
+    ' a lightness below 16. Equal hues must give no NaN from rounding.
     <Theory>
-    <InlineData(3, 73, 25, -18, 50, 2.5, 0, 20.81496)>
-    <InlineData(3, 10, 2.5, 0, 73, 25, -18, 39.81978)>
-    <InlineData(46, 73, 25, -18, 50, 2.5, 0, 65.1698)>
-    <InlineData(46, 10, 2.5, 0, 73, 25, -18, 39.8766)>
+    <InlineData(3, 73, 25, -18, 50, 2.5, 0, 16.87396)>
+    <InlineData(3, 10, 2.5, 0, 73, 25, -18, 71.59944)>
+    <InlineData(46, 73, 25, -18, 50, 2.5, 0, 22.73732)>
+    <InlineData(46, 10, 2.5, 0, 73, 25, -18, 128.55492)>
+    <InlineData(46, 50, 1, 1, 60, 2, 2, 9.39242)>
     Public Sub CmcWeightsFollowTheFirstColour(ByVal method As Integer, ByVal l1 As Double, ByVal a1 As Double, ByVal b1 As Double, ByVal l2 As Double, ByVal a2 As Double, ByVal b2 As Double, ByVal expected As Double)
         Assert.Equal(expected, ComputeColorDifference(method, l1, a1, b1, l2, a2, b2), 0.0001)
     End Sub
