@@ -249,23 +249,23 @@ Module ColorConversions
 
         Dim sqrtY As Double = Math.Sqrt(y)
 
-        Dim jz As Double = 10.0 * sqrtY
-        Dim az As Double = 17.5 * (((1.02 * x) - y) / sqrtY)
-        Dim bz As Double = 7.0 * ((y - (0.847 * z)) / sqrtY)
+        Dim l As Double = 10.0 * sqrtY
+        Dim a As Double = 17.5 * (((1.02 * x) - y) / sqrtY)
+        Dim b As Double = 7.0 * ((y - (0.847 * z)) / sqrtY)
 
-        Return New ColorValues With {.FirstValue = jz, .SecondValue = az, .ThirdValue = bz}
+        Return New ColorValues With {.FirstValue = l, .SecondValue = a, .ThirdValue = b}
 
     End Function
     Public Function XyzToLuv(ByVal x As Double, ByVal y As Double, ByVal z As Double) As ColorValues
-        Dim iz As Double = x + 15 * y + 3 * z
+        Dim denominator As Double = x + 15 * y + 3 * z
 
         ' A zero or negative denominator is replaced by 0.11, so black yields finite u and v.
-        If (iz <= 0) Then
-            iz = 0.11
+        If (denominator <= 0) Then
+            denominator = 0.11
         End If
 
-        Dim uiz As Double = (4 * x) / iz
-        Dim viz As Double = (9 * y) / iz
+        Dim uPrime As Double = (4 * x) / denominator
+        Dim vPrime As Double = (9 * y) / denominator
 
         Dim var_Y As Double = y / 100
 
@@ -275,11 +275,11 @@ Module ColorConversions
             var_Y = (7.787 * var_Y) + (16 / 116)
         End If
 
-        Dim jz As Double = 116 * var_Y - 16
-        Dim az As Double = 13 * jz * (uiz - 0.19783982482140777)
-        Dim bz As Double = 13 * jz * (viz - 0.46833630293240974)
+        Dim l As Double = 116 * var_Y - 16
+        Dim u As Double = 13 * l * (uPrime - 0.19783982482140777)
+        Dim v As Double = 13 * l * (vPrime - 0.46833630293240974)
 
-        Return New ColorValues With {.FirstValue = jz, .SecondValue = az, .ThirdValue = bz}
+        Return New ColorValues With {.FirstValue = l, .SecondValue = u, .ThirdValue = v}
 
     End Function
     Public Function XyzToXyy(ByVal x As Double, ByVal y As Double, ByVal z As Double) As ColorValues
@@ -326,9 +326,9 @@ Module ColorConversions
                 Dim c2c As Double = Math.Sqrt(c1s + c2s)
 
                 Dim ac As Double = (c1c + c2c) / 2
-                Dim acp3 As Double = ac ^ 7
+                Dim acp7 As Double = ac ^ 7
 
-                Dim g As Double = 0.5 * (1 - Math.Sqrt(acp3 / (acp3 + pow_25_7)))
+                Dim g As Double = 0.5 * (1 - Math.Sqrt(acp7 / (acp7 + pow_25_7)))
 
                 Dim ap1 As Double = (1 + g) * a1
                 Dim ap2 As Double = (1 + g) * a2
@@ -620,9 +620,9 @@ Module ColorConversions
                 Dim c2c As Double = Math.Sqrt(c1s + c2s)
 
                 Dim ac As Double = (c1c + c2c) / 2
-                Dim acp3 As Double = ac ^ 7
+                Dim acp7 As Double = ac ^ 7
 
-                Dim g As Double = 0.5 * (1 - Math.Sqrt(acp3 / (acp3 + pow_25_7)))
+                Dim g As Double = 0.5 * (1 - Math.Sqrt(acp7 / (acp7 + pow_25_7)))
 
                 Dim ap1 As Double = (1 + g) * a1
                 Dim ap2 As Double = (1 + g) * a2
@@ -726,37 +726,35 @@ Module ColorConversions
                                  2 + (dh / (1 + 0.015 * c1)) ^
                                  2)
             Case 46
-                Dim v1 As Double = Math.Sqrt(a1 ^ 2 + b1 ^ 2)
-                'C1
-                Dim v2 As Double = Math.Sqrt(a2 ^ 2 + b2 ^ 2)
-                'C2
+                Dim c1 As Double = Math.Sqrt(a1 ^ 2 + b1 ^ 2)
+                Dim c2 As Double = Math.Sqrt(a2 ^ 2 + b2 ^ 2)
 
-                Dim v5 As Double = Math.Sqrt(v1 ^ 4 / (v1 ^ 4 + 1900))
+                Dim f As Double = Math.Sqrt(c1 ^ 4 / (c1 ^ 4 + 1900))
                 Dim h As Double = HueAngle(a1, b1)
-                Dim v4 As Double
+                Dim t As Double
                 If (h < 164 Or h > 345) Then
                     ' CInt rounds the angle to a whole degree (half to even) before the cosine, so
                     ' fractional hues share a value.
-                    v4 = 0.36 + Math.Abs(0.4 * Math.Cos(IntDegreesToRadians(CInt(35 + h))))
+                    t = 0.36 + Math.Abs(0.4 * Math.Cos(IntDegreesToRadians(CInt(35 + h))))
                 Else
-                    v4 = 0.56 + Math.Abs(0.2 * Math.Cos(IntDegreesToRadians(CInt(168 + h))))
+                    t = 0.56 + Math.Abs(0.2 * Math.Cos(IntDegreesToRadians(CInt(168 + h))))
                 End If
-                Dim v3 As Double
+                Dim sl As Double
                 If (l1 < 16) Then
-                    v3 = 0.511
+                    sl = 0.511
                 Else
-                    v3 = 0.040975 * l1 / (1.0 + 0.01765 * l1)
+                    sl = 0.040975 * l1 / (1.0 + 0.01765 * l1)
                 End If
-                Dim v6 As Double = 0.0638 * v1 / (1 + 0.0131 * v1) + 0.638
-                Dim v7 As Double = (v5 * v4 + 1.0 - v5) * v6
-                Dim v8 As Double = Math.Sqrt(Math.Max(0, ((a2 - a1) ^ 2) +
+                Dim sc As Double = 0.0638 * c1 / (1 + 0.0131 * c1) + 0.638
+                Dim sh As Double = (f * t + 1.0 - f) * sc
+                Dim dh As Double = Math.Sqrt(Math.Max(0, ((a2 - a1) ^ 2) +
                                              ((b2 - b1) ^
-                                              2) - (v2 -
-                                                    v1) ^ 2))
-                v3 = (l2 - l1) / v3
-                v6 = (v2 - v1) / v6
-                v7 = v8 / v7
-                Return Math.Sqrt(v3 ^ 2 + v6 ^ 2 + v7 ^ 2)
+                                              2) - (c2 -
+                                                    c1) ^ 2))
+                sl = (l2 - l1) / sl
+                sc = (c2 - c1) / sc
+                sh = dh / sh
+                Return Math.Sqrt(sl ^ 2 + sc ^ 2 + sh ^ 2)
 
 
             ' An unknown method returns 0, which reads the same as identical colours.
