@@ -26,9 +26,9 @@ Module ColorConversions
         Dim S As Double = 0
         Dim L As Double = 0
 
-        r = CDbl(red) / 255
-        g = CDbl(green) / 255
-        b = CDbl(blue) / 255
+        r = red / 255
+        g = green / 255
+        b = blue / 255
 
         max = Math.Max(r, Math.Max(g, b))
         min = Math.Min(r, Math.Min(g, b))
@@ -76,9 +76,9 @@ Module ColorConversions
         Dim S As Double = 0
         Dim v As Double = 0
 
-        r = CDbl(red) / 255
-        g = CDbl(green) / 255
-        b = CDbl(blue) / 255
+        r = red / 255
+        g = green / 255
+        b = blue / 255
 
         max = Math.Max(r, Math.Max(g, b))
         min = Math.Min(r, Math.Min(g, b))
@@ -293,7 +293,7 @@ Module ColorConversions
     End Function
     Public Function RgbToYcbcr(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As ColorValues
         ' The +128 offset centres Cb and Cr, e.g. grey (100, 100, 100) gives Y = 100, Cb = 128.
-        Return New ColorValues With {.FirstValue = 0.299 * red + 0.587 * green + 0.114 * blue, .SecondValue = -0.169 * red - 0.331 * green + 0.5 * blue + CDbl(128), .ThirdValue = 0.5 * red - 0.419 * green - 0.081 * blue + CDbl(128)}
+        Return New ColorValues With {.FirstValue = 0.299 * red + 0.587 * green + 0.114 * blue, .SecondValue = -0.169 * red - 0.331 * green + 0.5 * blue + 128, .ThirdValue = 0.5 * red - 0.419 * green - 0.081 * blue + 128}
     End Function
     Public Function RgbToYuv(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As ColorValues
         ' Same rows as RgbToYcbcr but without the 128 offset.
