@@ -59,9 +59,7 @@ Module ColorConversions
             S = (max - min) / (2 - (max + min))
         End If
 
-        Dim res As New ColorValues With {.FirstValue = H, .SecondValue = S, .ThirdValue = L}
-
-        Return res
+        Return New ColorValues With {.FirstValue = H, .SecondValue = S, .ThirdValue = L}
     End Function
     Public Function RgbToHsv(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As ColorValues
         'rgb normalized to [0,1]
@@ -110,9 +108,7 @@ Module ColorConversions
         'v calculation
         v = max
 
-        Dim res As New ColorValues With {.FirstValue = H, .SecondValue = S, .ThirdValue = v}
-
-        Return res
+        Return New ColorValues With {.FirstValue = H, .SecondValue = S, .ThirdValue = v}
     End Function
     Public Function RgbToYiq(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As ColorValues
         ' Inputs stay on the 0..255 scale; each chroma row sums to zero, so any grey gives I = Q =
@@ -308,8 +304,7 @@ Module ColorConversions
         Dim lab1 As ColorValues = RgbToLab(red1, green1, blue1)
         Dim lab2 As ColorValues = RgbToLab(red2, green2, blue2)
 
-        Dim difference As Double = ComputeColorDifference(method, lab1.FirstValue, lab1.SecondValue, lab1.ThirdValue, lab2.FirstValue, lab2.SecondValue, lab2.ThirdValue)
-        Return difference
+        Return ComputeColorDifference(method, lab1.FirstValue, lab1.SecondValue, lab1.ThirdValue, lab2.FirstValue, lab2.SecondValue, lab2.ThirdValue)
     End Function
     Public Function ComputeColorDifference(ByVal method As Integer, ByVal l1 As Double, ByVal a1 As Double, ByVal b1 As Double, ByVal l2 As Double, ByVal a2 As Double, ByVal b2 As Double) As Double
         Select Case method
@@ -431,8 +426,6 @@ Module ColorConversions
                 Dim daps As Double = dap * dap
                 Dim dbp As Double = b1 - b2
                 Dim dbps As Double = dbp * dbp
-
-                Dim de As Double = Math.Sqrt(dlps + daps + dbps)
 
                 Dim c1c As Double = Math.Sqrt(c1 + c2)
                 Dim c2c As Double = Math.Sqrt(c1s + c2s)
@@ -569,8 +562,6 @@ Module ColorConversions
                 Dim daps As Double = dap * dap
                 Dim dbp As Double = b1 - b2
                 Dim dbps As Double = dbp * dbp
-
-                Dim de As Double = Math.Sqrt(dlps + daps + dbps)
 
                 Dim c1c As Double = Math.Sqrt(c1 + c2)
                 Dim c2c As Double = Math.Sqrt(c1s + c2s)
@@ -715,8 +706,6 @@ Module ColorConversions
                 End If
 
                 Dim dlp As Double = l1 - l2
-                Dim dap As Double = a1 - a2
-                Dim dbp As Double = b1 - b2
 
                 ' Chroma and hue weights use the first colour's chroma; the lightness difference
                 ' is not scaled.
@@ -789,13 +778,11 @@ Module ColorConversions
     ''' The Integer parameter means callers lose any fractional degrees before conversion.
     ''' </summary>
     Public Function IntDegreesToRadians(ByVal degrees As Integer) As Double
-        Dim radians As Double = degrees * 3.14159265358979 / 180
-        Return radians
+        Return degrees * 3.14159265358979 / 180
     End Function
     Public Function RgbToLab(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As ColorValues
         Dim xyz As ColorValues = RgbToXyz(red, green, blue)
-        Dim lab As ColorValues = XyzToLab(xyz.FirstValue, xyz.SecondValue, xyz.ThirdValue)
-        Return lab
+        Return XyzToLab(xyz.FirstValue, xyz.SecondValue, xyz.ThirdValue)
     End Function
     ''' <summary>
     ''' LCh returns lightness, chroma, then hue in degrees.
@@ -803,23 +790,19 @@ Module ColorConversions
     Public Function RgbToLch(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As ColorValues
         Dim xyz As ColorValues = RgbToXyz(red, green, blue)
         Dim lab As ColorValues = XyzToLab(xyz.FirstValue, xyz.SecondValue, xyz.ThirdValue)
-        Dim lch As ColorValues = LabToLch(lab.FirstValue, lab.SecondValue, lab.ThirdValue)
-        Return lch
+        Return LabToLch(lab.FirstValue, lab.SecondValue, lab.ThirdValue)
     End Function
     Public Function RgbToHunterLab(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As ColorValues
         Dim xyz As ColorValues = RgbToXyz(red, green, blue)
-        Dim hunterLab As ColorValues = XyzToHunterLab(xyz.FirstValue, xyz.SecondValue, xyz.ThirdValue)
-        Return hunterLab
+        Return XyzToHunterLab(xyz.FirstValue, xyz.SecondValue, xyz.ThirdValue)
     End Function
     Public Function RgbToLuv(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As ColorValues
         Dim xyz As ColorValues = RgbToXyz(red, green, blue)
-        Dim luv As ColorValues = XyzToLuv(xyz.FirstValue, xyz.SecondValue, xyz.ThirdValue)
-        Return luv
+        Return XyzToLuv(xyz.FirstValue, xyz.SecondValue, xyz.ThirdValue)
     End Function
     Public Function RgbToXyy(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As ColorValues
         Dim xyz As ColorValues = RgbToXyz(red, green, blue)
-        Dim xyy As ColorValues = XyzToXyy(xyz.FirstValue, xyz.SecondValue, xyz.ThirdValue)
-        Return xyy
+        Return XyzToXyy(xyz.FirstValue, xyz.SecondValue, xyz.ThirdValue)
     End Function
 
 End Module
